@@ -1,7 +1,5 @@
 Public Class frmCollectData
 
-    Private orderId As String = ""
-
     Private Sub btnStartDataCollection_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStartDataCollection.Click
         If txtOrderId.Text.Trim = "" Then
             MsgBox("Please enter Order Id.", MsgBoxStyle.Critical, "Missing Order Id")
