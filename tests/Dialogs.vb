@@ -28,13 +28,13 @@ Friend Module Dialogs
     ''' </summary>
     Function ClickThrough(ByVal click As Action, Optional ByVal look As Action(Of Form) = Nothing) As List(Of String)
         Dim titles As New List(Of String)
-        Dim seen As New List(Of Form)
-        Dim before As Integer = Application.OpenForms.Count
+        ' Forms open before the click, and those already handled, are passed over.
+        Dim seen As New List(Of Form)(Application.OpenForms.Cast(Of Form)())
         Dim timer As New Timer()
         timer.Interval = 100
         AddHandler timer.Tick, Sub()
-                                   Dim f As Form = Application.OpenForms(Application.OpenForms.Count - 1)
-                                   If Application.OpenForms.Count <= before OrElse seen.Contains(f) Then Return
+                                   Dim f As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(o) Not seen.Contains(o))
+                                   If f Is Nothing Then Return
                                    seen.Add(f)
                                    titles.Add(f.Text)
                                    Try

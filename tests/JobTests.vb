@@ -18,6 +18,7 @@ Public Class ConnectTests
 
     <Fact>
     Public Sub ConnectOpensPickerWithOnlineUserDatabases()
+        dbResults = Nothing
         Dim listed As New List(Of String)
         Dim titles As List(Of String) = ConnectWith(ServerName(), "Collect#2026",
             Sub(w)
@@ -46,6 +47,7 @@ Public Class PickDatabasesTests
     <Fact>
     Public Sub SelectAllThenOkChecksEveryDatabaseAndOpensCollectData()
         Connect()
+        checkedDatabases = Nothing
         Dim f As New frmPickDatabases
         f.Show()
         ClickLink(f.llSelectAll)
