@@ -138,8 +138,8 @@ Public Module SqlServerStandIn
     Private Function Login(ByVal w As BinaryWriter, ByVal message As Byte()) As Boolean
         Dim user As String = LoginField(message, 40, False)
         Dim password As String = LoginField(message, 44, True)
-        For Each row As DataRow In databases("master").Tables("sys.sql_logins").Rows
-            If String.Equals(row("name"), user, StringComparison.OrdinalIgnoreCase) AndAlso row("password") = password Then
+        For Each row As DataRow In MasterRows("sys.sql_logins", user)
+            If row("password") = password Then
                 WriteDatabaseChange(w, "master", "")
                 Dim program As String = "Microsoft SQL Server"
                 w.Write(CByte(&HAD))
@@ -183,7 +183,7 @@ Public Module SqlServerStandIn
         Dim use As Match = Regex.Match(sql, "^\s*use\s+\[((?:[^\]]|\]\])*)\]", RegexOptions.IgnoreCase)
         If use.Success Then
             Dim name As String = use.Groups(1).Value.Replace("]]", "]")
-            Dim found As DataRow() = databases("master").Tables("sys.databases").Select("name = '" & name.Replace("'", "''") & "'")
+            Dim found As DataRow() = MasterRows("sys.databases", name)
             If found.Length = 0 Then
                 WriteError(w, 911, 16, "Database '" & name & "' does not exist. Make sure that the name is entered correctly.")
                 Exit Sub
@@ -223,11 +223,18 @@ Public Module SqlServerStandIn
         Dim values As New List(Of Object)
         For Each item As Match In Regex.Matches(sql, "(?:@@(\w+)|SERVERPROPERTY\s*\(\s*'([^']*)'\s*\))\s+as\s+\[?(\w+)\]?", RegexOptions.IgnoreCase)
             result.Columns.Add(item.Groups(3).Value)
-            Dim found As DataRow() = databases("master").Tables("server_properties").Select("name = '" & (item.Groups(1).Value & item.Groups(2).Value).Replace("'", "''") & "'")
+            Dim found As DataRow() = MasterRows("server_properties", item.Groups(1).Value & item.Groups(2).Value)
             values.Add(If(found.Length = 0, DBNull.Value, found(0)("value")))
         Next
         result.Rows.Add(values.ToArray())
         Return result
+    End Function
+
+    ''' <summary>
+    ''' The rows of a master table whose name column matches name, ignoring case.
+    ''' </summary>
+    Private Function MasterRows(ByVal table As String, ByVal name As String) As DataRow()
+        Return databases("master").Tables(table).Select("name = '" & name.Replace("'", "''") & "'")
     End Function
 
     ''' <summary>
