@@ -31,5 +31,6 @@ Public Class Form1
 
         Dim f As New frmPickDatabases
         f.ShowDialog()
+        f.Dispose()
     End Sub
 End Class

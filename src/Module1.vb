@@ -332,6 +332,7 @@ Module Module1
             Dim frm As New frmSendResults()
             frm.fileName = fileName
             frm.ShowDialog()
+            frm.Dispose()
 
         Catch ex As Exception
             MsgBox("Error writing file." & vbNewLine & ex.ToString)

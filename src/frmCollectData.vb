@@ -9,6 +9,8 @@ Public Class frmCollectData
         ' difference.
         orderId = txtOrderId.Text.Trim.ToUpper
 
+        ' Off while queries run, as DoEvents in UpdateStatus would otherwise start a second run.
+        btnStartDataCollection.Enabled = False
         UpdateStatus("")
         lblStatus.Visible = True
 
@@ -19,10 +21,16 @@ Public Class frmCollectData
         UpdateStatus("Saving results to file")
 
         SaveToFile()
+        btnStartDataCollection.Enabled = True
     End Sub
 
     Public Sub GetDatabaseData()
         Dim dt As DataTable = dbResults("(instance)")("databases")
+
+        ' Entries from an earlier run are dropped, so only the databases checked now are saved.
+        For Each oldName As String In dbResults.Keys.ToList()
+            If oldName <> "(instance)" Then dbResults.Remove(oldName)
+        Next
 
         'show progress
         ProgressBar1.Minimum = 0

@@ -60,6 +60,7 @@ Public Class frmPickDatabases
         Dim f As New frmCollectData
         ' Modal: this form stays open behind and regains control when collection closes.
         f.ShowDialog()
+        f.Dispose()
     End Sub
 
     ''' <summary>

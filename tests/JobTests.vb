@@ -88,6 +88,12 @@ Public Class CollectDataTests
         Return titles
     End Function
 
+    Private Function Saved(ByVal orderId As String) As Dictionary(Of String, Dictionary(Of String, DataTable))
+        Using stream As FileStream = File.OpenRead(Path.Combine(FileIO.SpecialDirectories.MyDocuments, "Order_" & orderId & ".bin"))
+            Return New BinaryFormatter().Deserialize(stream)
+        End Using
+    End Function
+
     <Fact>
     Public Sub StartSavesCheckedDatabasesToOrderFile()
         Connect()
@@ -96,17 +102,23 @@ Public Class CollectDataTests
         Dim titles As List(Of String) = Start(" #abc ", Sub(w) shown = CType(w, frmSendResults).txtFileName.Text)
 
         Assert.Equal({"Data Collection Successful!"}, titles)
-        Dim saved As String = Path.Combine(FileIO.SpecialDirectories.MyDocuments, "Order_ABC.bin")
         Assert.EndsWith("Order_ABC.bin", shown)
-        Assert.True(File.Exists(saved))
-        Dim results As Dictionary(Of String, Dictionary(Of String, DataTable))
-        Using stream As FileStream = File.OpenRead(saved)
-            results = New BinaryFormatter().Deserialize(stream)
-        End Using
+        Dim results As Dictionary(Of String, Dictionary(Of String, DataTable)) = Saved("ABC")
         Assert.Equal({"(instance)", "Sales"}, results.Keys)
         Assert.Equal(12, results("(instance)").Count)
         Assert.Equal({"indexes", "index_columns", "columns", "tables"}, results("Sales").Keys)
         Assert.Equal(2, results("Sales")("tables").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub StartAgainSavesOnlyTheDatabasesCheckedThen()
+        Connect()
+        checkedDatabases = New List(Of String) From {"Sales", "Inventory"}
+        Start("abc")
+        checkedDatabases = New List(Of String) From {"Inventory"}
+
+        Assert.Equal({"Data Collection Successful!"}, Start("abc"))
+        Assert.Equal({"(instance)", "Inventory"}, Saved("ABC").Keys)
     End Sub
 
     <Fact>
