@@ -48,10 +48,9 @@ Public Class frmCollectData
             AndAlso state = "ONLINE" AndAlso checkedDatabases.Contains(dbName) Then
                 'get database details for this db
                 For Each key As String In dbSql.Keys
-                    Dim s As String = dbSql(key)
                     UpdateStatus("Getting " & dbName & " database settings: " & key)
                     ' Doubling ] keeps the name one bracketed identifier, so "a]b" becomes [a]]b].
-                    Dim dtTemp As DataTable = ExecSqlReturnDataTable("use [" & dbName.Replace("]", "]]") & "]" & vbNewLine & s, Nothing)
+                    Dim dtTemp As DataTable = ExecSqlReturnDataTable("use [" & dbName.Replace("]", "]]") & "]" & vbNewLine & dbSql(key))
                     ' A Nothing result adds no entry, so a database whose queries all return
                     ' Nothing gets no key in dbResults.
                     If dtTemp IsNot Nothing Then
